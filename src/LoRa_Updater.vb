@@ -488,16 +488,16 @@ Public Class LoRa_Updater
 
         Loop While receive_buffer.Contains("REQEST") = False
         System.Threading.Thread.Sleep(500)
-        ' In VB, "/" is floating division and storing the result in an Integer rounds it rather
-        ' than truncating; for example, 3844 bytes gives 3843/64 + 1 = 61.05, stored as 61 chunks.
-        loop_max = ((read_size - 1) / UNIT_SIZE) + 1
+        ' "\" is integer division, so this is the count of 64-byte chunks the image needs; for
+        ' example, 3844 bytes gives 3843\64 + 1 = 61 chunks.
+        loop_max = ((read_size - 1) \ UNIT_SIZE) + 1
 
         byte_cnt = read_size Mod UNIT_SIZE
 
-        ' Pads the chunk count up to a multiple of 4; for example, 61 gives (60/4 + 1) * 4 = 64.
+        ' Pads the chunk count up to a multiple of 4; for example, 61 gives (60\4 + 1) * 4 = 64.
         ' Padding chunks are cut from byte_data past read_size, so the padded count times 64 must
         ' not run past the end of byte_data, or ArraySegment throws.
-        loop_max = ((loop_max - 1) / 4 + 1) * 4
+        loop_max = ((loop_max - 1) \ 4 + 1) * 4
 
         For loop_cnt = 0 To loop_max - 1
 

@@ -1,7 +1,7 @@
 Public Class StartTests
     <Fact>
     Public Sub Start_ShowsIdleAndThePortsWithTheFirstChosen()
-        Using program As New Program()
+        Using program As New ProgramUnderTest()
             Dim ports = SerialPort.GetPortNames()
             Dim combo = program.Control(Of ComboBox)("ComboBox_Port")
             Assert.Equal("LR1110 Updater", program.Form.Text)
