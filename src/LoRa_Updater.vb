@@ -167,6 +167,7 @@ Public Class LoRa_Updater
             Return ""
         End If
         file_name = OpenFileDialog1.FileName
+        dir_former = System.IO.Path.GetDirectoryName(file_name)
         Return file_name
     End Function
 
