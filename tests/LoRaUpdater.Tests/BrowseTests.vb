@@ -8,15 +8,15 @@ Public Class BrowseTests
         File.WriteAllText(header_name, "")
         Try
             Using program As New ProgramUnderTest()
-                Dim dialog = DirectCast(GetType(LoRa_Updater).GetProperty("OpenFileDialog1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(program.Form), OpenFileDialog)
+                Dim dialog = DirectCast(GetType(LoRa_Updater).GetProperty("OpenFileDialog1", ProgramUnderTest.PRIVATE_MEMBER).GetValue(program.Form), OpenFileDialog)
 
                 program.Press("Button_dialog_bin_name")
-                Answer(dialog, binary_name)
+                Answer(program, dialog, binary_name)
                 Dim binary_box = program.Control(Of TextBox)("TextBox_binary_name")
                 ProgramUnderTest.WaitFor(Function() If(program.OnUi(Function() binary_box.Text) = binary_name, "", Nothing))
 
                 program.Press("Button_dialog_header_name")
-                Assert.Equal(folder, Answer(dialog, header_name))
+                Assert.Equal(folder, Answer(program, dialog, header_name))
                 Dim header_box = program.Control(Of TextBox)("TextBox_header_name")
                 ProgramUnderTest.WaitFor(Function() If(program.OnUi(Function() header_box.Text) = header_name, "", Nothing))
             End Using
@@ -29,14 +29,14 @@ Public Class BrowseTests
     ''' Waits for the file dialog, types the file's name into it as a user does and presses its
     ''' Open button; gives the folder the dialog opened in.
     ''' </summary>
-    Private Shared Function Answer(dialog As OpenFileDialog, file_name As String) As String
-        Dim field = Function(name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dialog)
+    Private Shared Function Answer(program As ProgramUnderTest, dialog As OpenFileDialog, file_name As String) As String
+        Dim field = Function(name As String) GetType(FileDialog).GetField(name, ProgramUnderTest.PRIVATE_MEMBER).GetValue(dialog)
         Dim form = DirectCast(field("form"), Form)
         ProgramUnderTest.WaitFor(Function() If(form.Visible, "", Nothing))
-        Return DirectCast(form.Invoke(Function()
-                                          DirectCast(field("fileNameComboBox"), ComboBox).Text = file_name
-                                          DirectCast(field("openSaveButton"), Button).PerformClick()
-                                          Return dialog.InitialDirectory
-                                      End Function), String)
+        Return program.OnUi(Function()
+                                DirectCast(field("fileNameComboBox"), ComboBox).Text = file_name
+                                DirectCast(field("openSaveButton"), Button).PerformClick()
+                                Return dialog.InitialDirectory
+                            End Function)
     End Function
 End Class

@@ -8,7 +8,7 @@
 Public NotInheritable Class ProgramUnderTest
     Implements IDisposable
 
-    Const PRIVATE_FIELD As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+    Public Const PRIVATE_MEMBER As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
     Public ReadOnly Form As LoRa_Updater
     Private ReadOnly ui_thread As Thread
 
@@ -18,11 +18,20 @@ Public NotInheritable Class ProgramUnderTest
         ui_thread.IsBackground = True
         ui_thread.Start()
         Form = WaitFor(Function() OpenForms().OfType(Of LoRa_Updater)().FirstOrDefault(Function(f) f.Visible))
+        ' Mono keeps one mouse-hover timer for all threads, and a window that opens under the
+        ' pointer on another thread (a message box from the worker) can move that timer while
+        ' this window's thread reads it. So the pointer rests in the screen's far corner.
+        OnUi(Function()
+                 Cursor.Position = New Drawing.Point(Screen.PrimaryScreen.Bounds.Right - 1, Screen.PrimaryScreen.Bounds.Bottom - 1)
+                 Return True
+             End Function)
     End Sub
 
     ''' <summary>Runs the function on the window's thread and gives its result.</summary>
     Public Function OnUi(Of T)(action As Func(Of T)) As T
-        Return DirectCast(Form.Invoke(action), T)
+        Dim result = Form.BeginInvoke(action)
+        If Not result.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("The window's thread does not answer")
+        Return DirectCast(Form.EndInvoke(result), T)
     End Function
 
     Public Function Control(Of T As Control)(name As String) As T
@@ -43,7 +52,7 @@ Public NotInheritable Class ProgramUnderTest
 
     ''' <summary>Mono shows a message box as a form that keeps its text in msgbox_text.</summary>
     Private Shared ReadOnly MESSAGE_TEXT As Reflection.FieldInfo =
-        GetType(MessageBox).GetNestedType("MessageBoxForm", Reflection.BindingFlags.NonPublic).GetField("msgbox_text", PRIVATE_FIELD)
+        GetType(MessageBox).GetNestedType("MessageBoxForm", Reflection.BindingFlags.NonPublic).GetField("msgbox_text", PRIVATE_MEMBER)
 
     Public Shared Function MessageBoxShown() As Form
         Return OpenForms().FirstOrDefault(Function(f) MESSAGE_TEXT.DeclaringType.IsInstanceOfType(f))
@@ -51,13 +60,13 @@ Public NotInheritable Class ProgramUnderTest
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The worker thread must be done with the window before it closes.
-        Dim running = GetType(LoRa_Updater).GetField("update_running", PRIVATE_FIELD)
+        Dim running = GetType(LoRa_Updater).GetField("update_running", PRIVATE_MEMBER)
         WaitFor(Function() If(CBool(running.GetValue(Form)), Nothing, ""))
-        Form.Invoke(New MethodInvoker(AddressOf Form.Close))
-        ui_thread.Join(10000)
+        Form.BeginInvoke(New MethodInvoker(AddressOf Form.Close))
+        If Not ui_thread.Join(10000) Then Throw New TimeoutException("The window does not close")
     End Sub
 
-    Public Shared Function OpenForms() As Form()
+    Private Shared Function OpenForms() As Form()
         Try
             Return Application.OpenForms.Cast(Of Form)().ToArray()
         Catch ex As InvalidOperationException ' another thread opened or closed a form meanwhile

@@ -21,7 +21,7 @@ Public Class StartTests
                                           combo.Items.Add("COM99")
                                           ' WM_DEVICECHANGE, which Windows sends when a device comes or goes
                                           Dim device_change = Message.Create(program.Form.Handle, &H219, IntPtr.Zero, IntPtr.Zero)
-                                          GetType(LoRa_Updater).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(program.Form, {device_change})
+                                          GetType(LoRa_Updater).GetMethod("WndProc", ProgramUnderTest.PRIVATE_MEMBER).Invoke(program.Form, {device_change})
                                           Return combo.Items.Cast(Of String)().ToArray()
                                       End Function)
             Assert.Equal(SerialPort.GetPortNames(), listed)
