@@ -13,12 +13,12 @@ Public Class BrowseTests
                 program.Press("Button_dialog_bin_name")
                 Answer(program, dialog, binary_name)
                 Dim binary_box = program.Control(Of TextBox)("TextBox_binary_name")
-                ProgramUnderTest.WaitFor(Function() If(program.OnUi(Function() binary_box.Text) = binary_name, "", Nothing))
+                ProgramUnderTest.WaitUntil(Function() program.OnUi(Function() binary_box.Text) = binary_name)
 
                 program.Press("Button_dialog_header_name")
                 Assert.Equal(folder, Answer(program, dialog, header_name))
                 Dim header_box = program.Control(Of TextBox)("TextBox_header_name")
-                ProgramUnderTest.WaitFor(Function() If(program.OnUi(Function() header_box.Text) = header_name, "", Nothing))
+                ProgramUnderTest.WaitUntil(Function() program.OnUi(Function() header_box.Text) = header_name)
             End Using
         Finally
             Directory.Delete(folder, True)
@@ -32,7 +32,7 @@ Public Class BrowseTests
     Private Shared Function Answer(program As ProgramUnderTest, dialog As OpenFileDialog, file_name As String) As String
         Dim field = Function(name As String) GetType(FileDialog).GetField(name, ProgramUnderTest.PRIVATE_MEMBER).GetValue(dialog)
         Dim form = DirectCast(field("form"), Form)
-        ProgramUnderTest.WaitFor(Function() If(form.Visible, "", Nothing))
+        ProgramUnderTest.WaitUntil(Function() form.Visible)
         Return program.OnUi(Function()
                                 DirectCast(field("fileNameComboBox"), ComboBox).Text = file_name
                                 DirectCast(field("openSaveButton"), Button).PerformClick()

@@ -61,7 +61,7 @@ Public NotInheritable Class ProgramUnderTest
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The worker thread must be done with the window before it closes.
         Dim running = GetType(LoRa_Updater).GetField("update_running", PRIVATE_MEMBER)
-        WaitFor(Function() If(CBool(running.GetValue(Form)), Nothing, ""))
+        WaitUntil(Function() Not CBool(running.GetValue(Form)))
         Form.BeginInvoke(New MethodInvoker(AddressOf Form.Close))
         If Not ui_thread.Join(10000) Then Throw New TimeoutException("The window does not close")
     End Sub
@@ -73,6 +73,11 @@ Public NotInheritable Class ProgramUnderTest
             Return {}
         End Try
     End Function
+
+    ''' <summary>Polls until the condition holds, for at most a minute.</summary>
+    Public Shared Sub WaitUntil(condition As Func(Of Boolean))
+        WaitFor(Function() If(condition(), condition, Nothing))
+    End Sub
 
     ''' <summary>Polls until the function gives something other than Nothing, for at most a minute.</summary>
     Public Shared Function WaitFor(Of T As Class)(find As Func(Of T)) As T

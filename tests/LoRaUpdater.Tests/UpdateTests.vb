@@ -15,7 +15,7 @@ Public Class UpdateTests
     Private ReadOnly program As New ProgramUnderTest()
 
     Public Sub New()
-        ProgramUnderTest.WaitFor(Function() If(File.Exists("COM9") AndAlso File.Exists("board"), "", Nothing))
+        ProgramUnderTest.WaitUntil(Function() File.Exists("COM9") AndAlso File.Exists("board"))
     End Sub
 
     <Fact>
