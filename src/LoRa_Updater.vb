@@ -177,7 +177,7 @@ Public Class LoRa_Updater
         Dim read_line As String
         Dim ini_file As System.IO.StreamReader
         Dim cnt As Integer
-        file_name = TextBox_header_name.Text
+        file_name = Invoke(New Func(Of String)(Function() TextBox_header_name.Text))
         If file_name = "" Then
             MsgBox("Please Input Header File Name")
             Return False
@@ -250,7 +250,7 @@ Public Class LoRa_Updater
     Private Function Read_Binary()
 
         Dim file_name As String
-        file_name = TextBox_binary_name.Text
+        file_name = Invoke(New Func(Of String)(Function() TextBox_binary_name.Text))
         If file_name = "" Then
             MsgBox("Please Input Binary File Name")
             Return False
@@ -261,13 +261,14 @@ Public Class LoRa_Updater
         End If
 
         Try
-            Dim sin As New System.IO.FileStream(file_name,
+            Using sin As New System.IO.FileStream(file_name,
                     System.IO.FileMode.Open,
                     System.IO.FileAccess.Read)
 
-            ' Read is called once with the whole file length. A file longer than byte_data throws
-            ' and is reported as an open error. read_size is the byte count actually read.
-            read_size = sin.Read(byte_data, 0, sin.Length)
+                ' Read is called once with the whole file length. A file longer than byte_data throws
+                ' and is reported as an open error. read_size is the byte count actually read.
+                read_size = sin.Read(byte_data, 0, sin.Length)
+            End Using
         Catch ex As Exception
             MsgBox("Can't Open Binary File,  " & file_name)
             Return False
@@ -339,11 +340,11 @@ Public Class LoRa_Updater
         Loop While all_size > 0
         receive_buffer = ""
 
-        ' ReadExisting does not wait for data, so this loops until a line feed has arrived or a
-        ' read throws.
+        ' ReadChar waits up to ReadTimeout for a character and throws when none comes, and
+        ' ReadExisting adds what else has arrived; this loops until a line feed has arrived.
         Do
             Try
-                receive_temp = SerialPort1.ReadExisting()
+                receive_temp = ChrW(SerialPort1.ReadChar()) & SerialPort1.ReadExisting()
 
             Catch ex As Exception
                 MsgBox("Receive Error")
@@ -371,7 +372,7 @@ Public Class LoRa_Updater
         receive_buffer = ""
         Do
             Try
-                receive_temp = SerialPort1.ReadExisting()
+                receive_temp = ChrW(SerialPort1.ReadChar()) & SerialPort1.ReadExisting()
 
             Catch ex As Exception
                 MsgBox("Receive Error")
@@ -421,7 +422,7 @@ Public Class LoRa_Updater
         receive_buffer = ""
         Do
             Try
-                receive_temp = SerialPort1.ReadExisting()
+                receive_temp = ChrW(SerialPort1.ReadChar()) & SerialPort1.ReadExisting()
 
             Catch ex As Exception
                 MsgBox("Receive Error")
@@ -653,6 +654,7 @@ Public Class LoRa_Updater
         trd = New Thread(AddressOf Update_Thread)
         ' A background thread does not keep the process alive after the form closes.
         trd.IsBackground = True         ' バックグラウンドスレッドに
+        update_running = True
 
         trd.Start()                     ' スレッドを開始
     End Sub
