@@ -5,7 +5,7 @@ Imports System
 
 Public Class LoRa_Updater
 
-    Public Delegate Sub SetErrorDelegate() 'デリゲートの宣言
+    Public Delegate Sub SetControlDelegate() 'デリゲートの宣言
     Public PortName As String
     Dim trd As Thread
     Dim log_Message As String
@@ -28,7 +28,7 @@ Public Class LoRa_Updater
     Dim read_size As Integer
     ' WM_DEVICECHANGEメッセージ
     Const WM_DEVICECHANGE As Integer = &H219
-    Const MSB_CRCS As Integer = 7
+    Const MSB_BIT As Integer = 7
 
     ''' <summary>
     ''' The update runs on a worker thread, so UI changes are marshalled with Invoke. Invoke blocks
@@ -36,19 +36,19 @@ Public Class LoRa_Updater
     ''' right after.
     ''' </summary>
     Private Sub SetProgress()
-        Invoke(New SetErrorDelegate(AddressOf SetProgressSub))
+        Invoke(New SetControlDelegate(AddressOf SetProgressSub))
     End Sub
     Private Sub SetProgressSub()
         ProgressBar_Update.Value = update_progress
     End Sub
     Private Sub SetLog()
-        Invoke(New SetErrorDelegate(AddressOf SetLogSub))
+        Invoke(New SetControlDelegate(AddressOf SetLogSub))
     End Sub
     Private Sub SetLogSub()
         TextBox_Log.AppendText(log_Message & vbCrLf)
     End Sub
     Private Sub SetStatus()
-        Invoke(New SetErrorDelegate(AddressOf SetStatusSub))
+        Invoke(New SetControlDelegate(AddressOf SetStatusSub))
     End Sub
     Private Sub SetStatusSub()
         Label_Status.Text = status_Message
@@ -175,7 +175,7 @@ Public Class LoRa_Updater
     Private Function Read_Header()
         Dim file_name As String
         Dim read_line As String
-        Dim ini_file As System.IO.StreamReader
+        Dim header_file As System.IO.StreamReader
         Dim cnt As Integer
         file_name = Invoke(New Func(Of String)(Function() TextBox_header_name.Text))
         If file_name = "" Then
@@ -183,7 +183,7 @@ Public Class LoRa_Updater
             Return False
         End If
         Try
-            ini_file = My.Computer.FileSystem.OpenTextFileReader(file_name, System.Text.Encoding.Default)
+            header_file = My.Computer.FileSystem.OpenTextFileReader(file_name, System.Text.Encoding.Default)
         Catch ex As Exception     ' 例外が発生した時の処理
             MsgBox("Can't Open Initialize File,  " & file_name)
             Return False
@@ -193,16 +193,16 @@ Public Class LoRa_Updater
         image_size = 0
         firmware_update_to = -1
         firmware_version = ""
-        Do While Not ini_file.EndOfStream()
+        Do While Not header_file.EndOfStream()
 
 
-            read_line = ini_file.ReadLine()
+            read_line = header_file.ReadLine()
             Load_header_Sub(read_line)
 
 
             cnt = cnt + 1
         Loop
-        ini_file.Close()
+        header_file.Close()
         log_Message = "Image Size=" & image_size.ToString & vbCrLf
         SetLog()
         log_Message = "firmware_update_to=" & firmware_update_to.ToString & vbCrLf
@@ -220,8 +220,8 @@ Public Class LoRa_Updater
 
     Private Function Load_header_Sub(line1 As String) As Boolean
         Dim line_split As String()
-        Dim fish1 As String
-        Dim fish2 As String
+        Dim directive As String
+        Dim macro_name As String
         Dim value1 As String
         Dim line_cnt As Integer
         ' Tokens must be separated by exactly one space. Extra spaces or tabs produce different
@@ -231,18 +231,18 @@ Public Class LoRa_Updater
         If line_cnt < 3 Then
             Return False
         End If
-        fish1 = line_split(0).Trim
-        fish2 = line_split(1).Trim
+        directive = line_split(0).Trim
+        macro_name = line_split(1).Trim
         value1 = line_split(2).Trim
 
-        If fish1 = "#define" Then
+        If directive = "#define" Then
             ' An unparsable value becomes 0 through CInt_Try, which the later size checks reject.
-            If fish2 = "LR1110_FIRMWARE_IMAGE_SIZE" Then image_size = CInt_Try(value1)
-            If fish2 = "LR1110_FIRMWARE_UPDATE_TO" Then
+            If macro_name = "LR1110_FIRMWARE_IMAGE_SIZE" Then image_size = CInt_Try(value1)
+            If macro_name = "LR1110_FIRMWARE_UPDATE_TO" Then
                 If value1 = "LR1110_FIRMWARE_UPDATE_TO_TRX" Then firmware_update_to = 0
                 If value1 = "LR1110_FIRMWARE_UPDATE_TO_MODEM" Then firmware_update_to = 1
             End If
-            If fish2 = "LR1110_FIRMWARE_VERSION" Then firmware_version = value1
+            If macro_name = "LR1110_FIRMWARE_VERSION" Then firmware_version = value1
         End If
         Return True
     End Function
@@ -401,7 +401,7 @@ Public Class LoRa_Updater
     End Function
 
 
-    Private Function Uart_Send_Receive_Binany_Try(ByRef send_buffer() As Byte, ByVal send_size As Integer, ByRef receive_buffer As String) As Boolean
+    Private Function Uart_Send_Receive_Binary_Try(ByRef send_buffer() As Byte, ByVal send_size As Integer, ByRef receive_buffer As String) As Boolean
         Dim receive_temp As String
         Dim i As Integer
 
@@ -537,7 +537,7 @@ Public Class LoRa_Updater
 
             ' send_size is 70, and send_buffer has 75 elements because the logging loop reads
             ' index send_size as well.
-            ret = Uart_Send_Receive_Binany_Try(send_buffer, UNIT_SIZE + 6, receive_buffer)
+            ret = Uart_Send_Receive_Binary_Try(send_buffer, UNIT_SIZE + 6, receive_buffer)
             If ret = False Then
                 Return False
             End If
@@ -733,8 +733,8 @@ Public Class LoRa_Updater
         For i = 0 To size - 1
             crc8 = crc8 Xor buff(i)
 
-            ' MSB_CRCS is 7, so this runs 8 times, once per bit.
-            For j = 0 To MSB_CRCS
+            ' MSB_BIT is 7, so this runs 8 times, once per bit.
+            For j = 0 To MSB_BIT
                 If (crc8 And &H80) <> 0 Then
                     ' crc8 is an Integer, so shifted-out bits pile up above bit 7. Only bit 7 is
                     ' tested and those higher bits never reach the low byte, so the mask at the
