@@ -176,7 +176,6 @@ Public Class LoRa_Updater
         Dim file_name As String
         Dim read_line As String
         Dim header_file As System.IO.StreamReader
-        Dim cnt As Integer
         file_name = Invoke(New Func(Of String)(Function() TextBox_header_name.Text))
         If file_name = "" Then
             MsgBox("Please Input Header File Name")
@@ -189,7 +188,6 @@ Public Class LoRa_Updater
             Return False
         End Try
 
-        cnt = 0
         image_size = 0
         firmware_update_to = -1
         firmware_version = ""
@@ -199,8 +197,6 @@ Public Class LoRa_Updater
             read_line = header_file.ReadLine()
             Load_header_Sub(read_line)
 
-
-            cnt = cnt + 1
         Loop
         header_file.Close()
         log_Message = "Image Size=" & image_size.ToString & vbCrLf
@@ -446,11 +442,8 @@ Public Class LoRa_Updater
         Dim crc8_value As Byte
         Dim loop_cnt As UInteger
         Dim loop_max As Integer
-        Dim byte_cnt As Integer
-        Dim loop_address As Integer
         Dim send_buffer(74) As Byte
         Dim receive_buffer As String
-        Dim send_ascii As String
         Dim i As UInteger
 
         ret = True
@@ -494,8 +487,6 @@ Public Class LoRa_Updater
         ' example, 3844 bytes gives 3843\64 + 1 = 61 chunks.
         loop_max = ((read_size - 1) \ UNIT_SIZE) + 1
 
-        byte_cnt = read_size Mod UNIT_SIZE
-
         ' Pads the chunk count up to a multiple of 4; for example, 61 gives (60\4 + 1) * 4 = 64.
         ' Padding chunks are cut from byte_data past read_size, so the padded count times 64 must
         ' not run past the end of byte_data, or ArraySegment throws.
@@ -519,7 +510,6 @@ Public Class LoRa_Updater
             data_array = New ArraySegment(Of Byte)(byte_data, UNIT_SIZE * loop_cnt, UNIT_SIZE).ToArray()
 
             crc8_value = CRC8_calc(data_array, UNIT_SIZE)
-            loop_address = UNIT_SIZE * loop_cnt
 
 
             ' Each frame is a 4-byte little-endian byte address, the CRC, a zero byte, then 64
@@ -748,7 +738,7 @@ Public Class LoRa_Updater
 
         Next
         crc8 = (crc8 And &HFF)
-        Return CType(crc8, Byte)
+        Return crc8
     End Function
 
 
